@@ -50,8 +50,8 @@ Public Class MTNClassTests
     End Function
 
     ''' <summary>
-    ''' Shows the dialog and waits until it has the focus, so that no message for it is left
-    ''' queued when it is disposed.
+    ''' Shows the dialog and waits until it has the focus, so that pressed keys and the window
+    ''' manager's requests reach it.
     ''' </summary>
     Private Shared Sub ShowAndWait(ByVal dialog As Form, Optional ByVal owner As Form = Nothing)
         dialog.Show(owner)
@@ -173,15 +173,16 @@ Public Class MTNClassTests
     Public Sub ProtectLocksAndUnlocksOnlyThatGroup()
         Using dialog As New TestDialog
             Dim locked As Control() = {dialog.Combo1, dialog.Button1, dialog.Radio1, dialog.Check1, dialog.Date1}
+            Dim lockedWithText As Control() = locked.Concat({dialog.Text1}).ToArray()
             dialog.Protect(1, True)
             Assert.True(dialog.Text1.ReadOnly)
             Assert.All(locked, Sub(field) Assert.False(field.Enabled))
-            Assert.All(locked.Concat({dialog.Text1}), Sub(field) Assert.False(field.TabStop))
+            Assert.All(lockedWithText, Sub(field) Assert.False(field.TabStop))
             Assert.False(dialog.Text2.ReadOnly Or Not dialog.Text2.TabStop)
             dialog.Protect(1, False)
             Assert.False(dialog.Text1.ReadOnly)
             Assert.All(locked, Sub(field) Assert.True(field.Enabled))
-            Assert.All(locked.Concat({dialog.Text1}), Sub(field) Assert.True(field.TabStop))
+            Assert.All(lockedWithText, Sub(field) Assert.True(field.TabStop))
         End Using
     End Sub
 

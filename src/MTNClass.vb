@@ -177,8 +177,9 @@ Public Class MTNClass
 
                 If targetCtl.GetType.ToString() = "lightbox.control.LboxDate" Then
                     If CType(targetCtl, LboxDate).Group = target Then
-                        CType(targetCtl, LboxDate).Checked = False
+                        ' Value is set first, because setting it on a shown picker ticks its check box.
                         CType(targetCtl, LboxDate).Value = Date.Today
+                        CType(targetCtl, LboxDate).Checked = False
                     End If
                 End If
 

@@ -95,12 +95,10 @@ Public Class MTNClass
     Protected Overrides Sub OnKeyDown(ByVal e As System.Windows.Forms.KeyEventArgs)
         If e.KeyCode = Keys.Escape Then
             '------------------------------------------------------------------
-            Dim r As DialogResult = _
-            MessageBox.Show("ダイアログを終了しますか?", _
+            If MessageBox.Show("ダイアログを終了しますか?", _
                                     "ESC", _
                                     MessageBoxButtons.YesNo, _
-                                    MessageBoxIcon.Question)
-            If r = DialogResult.Yes Then
+                                    MessageBoxIcon.Question) = DialogResult.Yes Then
                 ' Close still works here because it does not go through the SC_CLOSE system
                 ' command that WndProc swallows.
                 Me.Close()

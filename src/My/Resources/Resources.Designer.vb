@@ -31,7 +31,7 @@ Namespace My.Resources
         End Property
         
         '''<summary>
-        '''  すべてについて、現在のスレッドの CurrentUICulture プロパティをオーバーライドします
+        '''  このリソース クラスを使用するすべてのリソース検索について、
         '''  現在のスレッドの CurrentUICulture プロパティをオーバーライドします。
         '''</summary>
         <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)>  _
